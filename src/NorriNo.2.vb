@@ -323,7 +323,8 @@ Partial Public Class NorriNo
 
     Private Sub cmdDel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDel.Click
         ' The period check runs before anything else. A rejected date adds to misErrors and stops
-        ' the cancel.
+        ' the cancel. misErrors starts clear, so an earlier refusal does not block this one.
+        misErrors = VariantType.Empty
         Dim bResult As Boolean = ChckPerd(vochdate.Value)
         If bResult = False Then
             Dim retval As VariantType

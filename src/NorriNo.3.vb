@@ -10,6 +10,8 @@ Partial Public Class NorriNo
         Dim mChckPerd As Boolean
         Dim mAnswer As VariantType
 
+        ' misErrors starts clear, so a save refused earlier does not block this one.
+        misErrors = VariantType.Empty
         ' Totals are refreshed first because the DiffAmnt check below reads the recalculated
         ' difference.
         RefrTotal()

@@ -9,6 +9,7 @@ Partial Public Class NorriNo
             ' on.
             If DataGridView1.RowCount <= 0 Then Exit Sub
             txtMessage.Text = " "
+            mErrMessage = " "
             With DataGridView1
                 ' The help key fills the current column through a lookup or the date picker. The
                 ' checks below then run on the same column, so a picked code is validated just
@@ -209,6 +210,8 @@ Partial Public Class NorriNo
                 End If
             End With
 
+            ' The status strip shows the line check's message, or a blank when the line is valid.
+            txtMessage.Text = mErrMessage
             ' Totals are refreshed after every cell action in add mode, including ones that
             ' changed nothing.
             Call RefrTotal()

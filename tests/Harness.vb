@@ -62,6 +62,9 @@ Friend Module Harness
     Public Sub OnUi(ByVal body As Action)
         If UiThread Is Nothing Then
             IO.Directory.SetCurrentDirectory(AppDomain.CurrentDomain.BaseDirectory)
+            ' A window manager activates the screen as on a desktop; SendKeys goes to the active window.
+            Process.Start("openbox")
+            Thread.Sleep(1000)
             UiThread = New Thread(Sub()
                                       For Each a In Work.GetConsumingEnumerable()
                                           a()
@@ -87,27 +90,39 @@ Friend Module Harness
     End Sub
 
     ''' <summary>
-    ''' Resets the database, opens the screen through MAINCLASS.callform and ShowDialog, runs steps
-    ''' while it is shown, then closes it.
+    ''' Resets the database, runs prepare, opens the screen through MAINCLASS.callform and
+    ''' ShowDialog, runs each step from the screen's own message loop once the screen is the active
+    ''' window, then closes it.
     ''' </summary>
-    Public Sub OnScreen(ByVal tag As String, ByVal steps As Action(Of NorriNo), Optional ByVal prepare As Action = Nothing)
+    Public Sub OnScreenWith(ByVal prepare As Action, ByVal tag As String, ByVal ParamArray steps() As Action(Of NorriNo))
         ResetDb()
         If prepare IsNot Nothing Then prepare()
         OnUi(Sub()
                  Dim err As Exception = Nothing
                  Dim f As NorriNo = New MAINCLASS().callform(tag)
-                 AddHandler f.Shown, Sub()
-                                         Try
-                                             steps(f)
-                                         Catch ex As Exception
-                                             err = ex
-                                         End Try
-                                         f.Close()
-                                     End Sub
+                 Dim tmr As New Windows.Forms.Timer With {.Interval = 100}
+                 Dim nextStep As Integer = 0
+                 AddHandler tmr.Tick, Sub()
+                                          If Form.ActiveForm IsNot f Then Exit Sub
+                                          tmr.Stop()
+                                          Try
+                                              steps(nextStep)(f)
+                                              nextStep += 1
+                                          Catch ex As Exception
+                                              err = ex
+                                          End Try
+                                          If err Is Nothing AndAlso nextStep < steps.Length Then tmr.Start() Else f.Close()
+                                      End Sub
+                 AddHandler f.Shown, Sub() tmr.Start()
                  f.ShowDialog()
+                 tmr.Dispose()
                  f.Dispose()
                  If err IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(err).Throw()
              End Sub)
+    End Sub
+
+    Public Sub OnScreen(ByVal tag As String, ByVal ParamArray steps() As Action(Of NorriNo))
+        OnScreenWith(Nothing, tag, steps)
     End Sub
 
     ''' <summary>Clicks a toolbar button as a user would: only when it is enabled.</summary>
@@ -117,13 +132,14 @@ Friend Module Harness
     End Sub
 
     ''' <summary>
-    ''' Waits for the next modal dialog of type T to open, then runs answer on it. Returns at once;
-    ''' the answer runs inside the dialog's own message loop.
+    ''' Waits for the next modal dialog of type T to open and become the active window, as a user
+    ''' would, then runs answer on it. Returns at once; the answer runs inside the dialog's own
+    ''' message loop.
     ''' </summary>
     Public Sub WhenOpen(Of T As Form)(ByVal answer As Action(Of T), Optional ByVal typeName As String = Nothing)
         Dim tmr As New Windows.Forms.Timer With {.Interval = 50}
         AddHandler tmr.Tick, Sub()
-                                 Dim dlg As T = Application.OpenForms.OfType(Of T)().LastOrDefault(Function(f) f.Visible AndAlso f.Modal AndAlso (typeName Is Nothing OrElse f.GetType().Name = typeName) AndAlso Not TypeOf f Is NorriNo)
+                                 Dim dlg As T = Application.OpenForms.OfType(Of T)().LastOrDefault(Function(f) f.Visible AndAlso f.Modal AndAlso f Is Form.ActiveForm AndAlso (typeName Is Nothing OrElse f.GetType().Name = typeName) AndAlso Not TypeOf f Is NorriNo)
                                  If dlg Is Nothing Then Exit Sub
                                  tmr.Stop()
                                  tmr.Dispose()
@@ -135,8 +151,8 @@ Friend Module Harness
     ''' <summary>
     ''' Answers the next message box with the button whose text is given, and records its text.
     ''' </summary>
-    Public Function Answer(ByVal button As String) As List(Of String)
-        Dim said As New List(Of String)
+    Public Function Answer(ByVal button As String, Optional ByVal said As List(Of String) = Nothing) As List(Of String)
+        If said Is Nothing Then said = New List(Of String)
         WhenOpen(Of Form)(Sub(box)
                               said.Add(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box))
                               Dim buttons As Button() = box.GetType().GetField("buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)
