@@ -186,8 +186,8 @@ Module HelpModule
             Case "VOCHNO"
                 sHelpCapt = "Find : Document"
                 ' sHelpExst stays False, so FindWind is not opened for this key and FindGL is
-                ' shown instead. HelpShow returns currValu unless sHelpSele is True by the time
-                ' FindGL closes.
+                ' shown instead. HelpShow returns the picked number when sHelpSele is True by the
+                ' time FindGL closes, else an empty string.
                 sHelpExst = False
                 sHelpColWidth = "20,60,"
                 sHelpCol = 0
@@ -204,6 +204,9 @@ Module HelpModule
                         .ShowDialog()
                     End With
                 End If
+                ' currValu is the voucher type here; like the other document lookups, a cancelled
+                ' pick returns an empty string instead.
+                currValu = ""
 
             Case "BRANCODE"
                 sHelpCapt = "Find : Branches"
