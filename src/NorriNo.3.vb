@@ -103,6 +103,7 @@ Partial Public Class NorriNo
             mQuery = mQuery & "cheqdate='',"
             mQuery = mQuery & "cheqdrwn='',"
             mQuery = mQuery & "iscancel=0,cancuser='',cancdttm='',"
+            mQuery = mQuery & "docname='" & SqlText(Trim(docname.Text)) & "',"
 
             mQuery = mQuery & "updtuser='" & SqlText(sUserId) & "',"
             mQuery = mQuery & "updtdttm='" & Format(Now, "yyyyMMdd hh:mm") & "' "

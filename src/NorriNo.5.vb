@@ -324,10 +324,10 @@ Partial Public Class NorriNo
             ToFilename = ""
             If Len(Trim(FromFileFullPath)) = 0 Then Exit Sub
             If Not My.Computer.FileSystem.DirectoryExists(sStartupPath & "\documents") Then My.Computer.FileSystem.CreateDirectory(sStartupPath & "\documents")
-            ' This walks back to the last backslash to keep only the file name. For example,
-            ' "C:\docs\inv.pdf" gives "inv.pdf".
+            ' This walks back to the last backslash or slash to keep only the file name. For
+            ' example, "C:\docs\inv.pdf" and "/tmp/docs/inv.pdf" give "inv.pdf".
             For ix As Integer = Len(FromFileFullPath) To 1 Step -1
-                If Mid(FromFileFullPath, ix, 1) = "\" Then Exit For
+                If Mid(FromFileFullPath, ix, 1) = "\" Or Mid(FromFileFullPath, ix, 1) = "/" Then Exit For
                 ToFilename = Mid(FromFileFullPath, ix, 1) & ToFilename
             Next ix
             docname.Text = ToFilename
@@ -347,8 +347,13 @@ Partial Public Class NorriNo
         Dim tmpFileName As String = Trim(brancode.Text) & "_" & Trim(vochtype.Text) & "_" & Trim(vochno.Text) & "_" & Trim(docname.Text)
         Dim tmpFileFullPath As String = MWeb_URL_Docs & tmpFileName
         ' Process.Start hands the path to the shell, which opens it with whatever handler is
-        ' registered for it.
-        System.Diagnostics.Process.Start(tmpFileFullPath)
+        ' registered for it. Mono's shell start of a web address never reaches xdg-open, so there
+        ' xdg-open is called by name.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            System.Diagnostics.Process.Start("xdg-open", Chr(34) & tmpFileFullPath & Chr(34))
+        Else
+            System.Diagnostics.Process.Start(tmpFileFullPath)
+        End If
     End Sub
 
     Private Sub cmdClear_Click(sender As Object, e As EventArgs) Handles cmdClear.Click
