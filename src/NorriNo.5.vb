@@ -28,7 +28,7 @@ Partial Public Class NorriNo
                             .ShowDialog()
                         End With
                         ' Dates are stored as eight-digit text, year then month then day.
-                        If SelectPickDate = True Then DataGridView1.CurrentRow.Cells("REFDATE").Value = Format(sPickDate, "yyyyMMdd")
+                        If SelectPickDate = True Then DataGridView1.CurrentRow.Cells("REFDATE").Value = Format(CDate(sPickDate), "yyyyMMdd")
                         'projcode
                     ElseIf UCase(DataGridView1.Columns(DataGridView1.CurrentCell.ColumnIndex).Name) = UCase("projcode") Then
                         DataGridView1.CurrentRow.Cells("projcode").Value = HelpShow("projcode", Me.Name, "", "projcode", CInt(Val(brancode.Text)), "")
@@ -198,7 +198,7 @@ Partial Public Class NorriNo
                     With aForm
                         .ShowDialog()
                     End With
-                    If SelectPickDate = True Then DataGridView1.CurrentRow.Cells("REFDATE").Value = Format(sPickDate, "yyyyMMdd")
+                    If SelectPickDate = True Then DataGridView1.CurrentRow.Cells("REFDATE").Value = Format(CDate(sPickDate), "yyyyMMdd")
 
                 ElseIf UCase(DataGridView1.Columns(DataGridView1.CurrentCell.ColumnIndex).Name) = UCase("H_remarks") Then
                     ' The remarks panel edits a copy of the cell. Button1 writes it back to
