@@ -14,6 +14,9 @@ Public Class FindGL
                                            New MySqlParameter("@brancode", Val(brancode.Text)), New MySqlParameter("@vochtype", Trim(vochtype.Text)))
         DataGridView1.Columns(0).Width = 150
         DataGridView1.Columns(1).Width = 150
+    End Sub
+
+    Private Sub FindGL_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
         DataGridView1.Focus()
     End Sub
 

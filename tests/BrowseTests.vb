@@ -39,6 +39,18 @@ Public Class BrowseTests
                          Press(f.cmdFind)
                          Assert.Equal(Month & "0002", f.vochno.Text)
                          Assert.Equal("5001 1002", Codes(f))
+                         WhenOpen(Of FindGL)(Sub(w) KeyIn(w.DataGridView1, Keys.Escape))
+                         Press(f.cmdFind)
+                         Assert.Equal(Month & "0002", f.vochno.Text)
+                         WhenOpen(Of FindGL)(Sub(w)
+                                                 w.DataGridView1.CurrentCell = w.DataGridView1.Rows(2).Cells(0)
+                                                 Raise(w.DataGridView1, "OnCellDoubleClick", New DataGridViewCellEventArgs(0, 2))
+                                             End Sub)
+                         Press(f.cmdFind)
+                         Assert.Equal(Month & "0001", f.vochno.Text)
+                         WhenOpen(Of FindGL)(Sub(w) KeyIn(w.DataGridView1, Keys.Enter))
+                         Press(f.cmdFind)
+                         Assert.Equal(Month & "0003", f.vochno.Text)
                      End Sub)
     End Sub
 

@@ -161,6 +161,11 @@ Friend Module Harness
         Return said
     End Function
 
+    ''' <summary>Hands a key press to ctl's key pre-processing, as the message loop does.</summary>
+    Public Sub KeyIn(ByVal ctl As Control, ByVal key As Keys)
+        ctl.PreProcessMessage(Message.Create(ctl.Handle, &H100, New IntPtr(key), IntPtr.Zero))
+    End Sub
+
     ''' <summary>Raises a grid event as the keyboard or mouse would.</summary>
     Public Sub Raise(ByVal ctl As Control, ByVal onEvent As String, ByVal args As EventArgs)
         ctl.GetType().GetMethod(onEvent, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {args.GetType()}, Nothing).Invoke(ctl, {args})
