@@ -64,6 +64,13 @@ Public Class AttachmentTests
             "ftp://127.0.0.1:" & ftpPort, "http://127.0.0.1:" & Docs.WebPort & "/")
     End Sub
 
+    ''' <summary>With attachments on, puts a saved voucher whose document is inv.txt.</summary>
+    Private Sub SavedWithAttachment(ByVal no As String)
+        AttachmentsOn(Docs.FtpPort)
+        AddVoucher(no, Today, {"1001", 10D, 0D}, {"4001", 0D, 10D})
+        Sql("update glmast set docname='inv.txt'")
+    End Sub
+
     ''' <summary>Picks the file in the open-file dialog as a user would: types its path and Enter.</summary>
     Private Sub PickTheFile(ByVal f As NorriNo)
         WhenOpen(Of Form)(Sub(dlg)
@@ -122,11 +129,7 @@ Public Class AttachmentTests
         Process.Start("chmod", "+x " & browser).WaitForExit()
         Environment.SetEnvironmentVariable("BROWSER", browser)
         IO.File.WriteAllText(IO.Path.Combine(Docs.Folder, "1_JV_" & no & "_inv.txt"), "invoice 7")
-        OnScreenWith(Sub()
-                         AttachmentsOn(Docs.FtpPort)
-                         AddVoucher(no, Today, {"1001", 10D, 0D}, {"4001", 0D, 10D})
-                         Sql("update glmast set docname='inv.txt'")
-                     End Sub, FormTag(linkdoc:=no),
+        OnScreenWith(Sub() SavedWithAttachment(no), FormTag(linkdoc:=no),
                      Sub(f)
                          Assert.Equal("inv.txt", f.docname.Text)
                          f.cmdView.PerformClick()
@@ -143,11 +146,7 @@ Public Class AttachmentTests
     <Fact>
     Public Sub ClearEmptiesTheNameOnlyWhileEditing()
         Dim no As String = Month & "0001"
-        OnScreenWith(Sub()
-                         AttachmentsOn(Docs.FtpPort)
-                         AddVoucher(no, Today, {"1001", 10D, 0D}, {"4001", 0D, 10D})
-                         Sql("update glmast set docname='inv.txt'")
-                     End Sub, FormTag(linkdoc:=no),
+        OnScreenWith(Sub() SavedWithAttachment(no), FormTag(linkdoc:=no),
                      Sub(f)
                          Assert.False(f.cmdClear.Enabled)
                          Press(f.cmdEdt)
