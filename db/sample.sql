@@ -10,9 +10,9 @@ VALUES ('ADMIN', '', 'Administrator', 'A', 'GL', 0, 1, 0, 0, 0);
 
 INSERT INTO aduserbrans (userid, brancode) VALUES ('ADMIN', 1);
 
--- The year runs from 1 January to 1 January of the next year; its upper bound is exclusive.
+-- The year runs from 1 January to 31 December.
 INSERT INTO adyears (yearid, yearfrom, yearto, yeartag)
-VALUES (YEAR(CURDATE()), MAKEDATE(YEAR(CURDATE()), 1), MAKEDATE(YEAR(CURDATE()) + 1, 1), '');
+VALUES (YEAR(CURDATE()), MAKEDATE(YEAR(CURDATE()), 1), MAKEDATE(YEAR(CURDATE()) + 1, 1) - INTERVAL 1 DAY, '');
 
 INSERT INTO adsetup (brancode, cashcode, bankcode, CommCode, docs_attachments, helpwindow_autorefr)
 VALUES (1, '1001', '1002', '', 0, 1), (2, '', '', '', 0, 1);

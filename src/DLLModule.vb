@@ -96,8 +96,8 @@ Module DLLModule
 
         sDtFormat = "dd/MM/yyyy"
         sDtFormatMMM = "dd/MMM/yyyy"
-        sDtFmtSaveTm = "yyyy/MM/dd hh:mm"
-        sTimeFmt = "hh:mm"
+        sDtFmtSaveTm = "yyyy/MM/dd HH:mm"
+        sTimeFmt = "HH:mm"
         sDtFmtSave = "yyyy/MM/dd"
         sDtMask = "##/##/####"
         sDtEmpty = "__/__/____"
@@ -454,11 +454,11 @@ Module DLLModule
                 ChckPerd = False
             End If
         End If
-        ' The upper bound is exclusive and is checked only when the year row has a non-blank
-        ' yearto. For a year from 01/07/2023 to 30/06/2024, 30/06/2024 returns False and
-        ' 29/06/2024 returns True.
+        ' The upper bound is inclusive and is checked only when the year row has a non-blank
+        ' yearto. For a year from 01/07/2023 to 30/06/2024, 30/06/2024 returns True and
+        ' 01/07/2024 returns False.
         If (ChckPerd = True And sYearToExist >= 1) Then
-            If (entrdate >= sYearTo) Then
+            If (entrdate.Date > sYearTo) Then
                 ChckPerd = False
             Else
                 ChckPerd = True

@@ -6,7 +6,7 @@ Public Class RuleTests
     <Fact>
     Public Sub PeriodCheckTakesTheYearFromItsFirstDayUpToItsEnd()
         sYearFrom = #1/1/2026#
-        sYearTo = #1/1/2027#
+        sYearTo = #12/31/2026#
         sYearToExist = 1
         Assert.True(ChckPerd(#1/1/2026#))
         Assert.False(ChckPerd(#12/31/2025 11:59:00 PM#))
