@@ -55,7 +55,7 @@ Partial Public Class NorriNo
             misErrors = misErrors + 1
         End If
 
-        If misErrors <= 0 And DataGridView1.Rows.Count <= 0 Then
+        If misErrors <= 0 And (DataGridView1.Rows.Count <= 0 OrElse DataGridView1.Rows(0).IsNewRow) Then
             mAnswer = MsgBox("No Child Transactions exist, save will not process further", MsgBoxStyle.OkOnly, "WARNING")
             misErrors = misErrors + 1
         End If
@@ -82,7 +82,7 @@ Partial Public Class NorriNo
 
             mQuery = mQuery & "Values(" & Val(brancode.Text) & ",'" & SqlText(vochtype.Text) & "',"
             mQuery = mQuery & "'" & SqlText(Trim(Me.vochno.Text)) & "',"
-            mQuery = mQuery & "0,'','','" & SqlText(sUserId) & "','" & Format(Now, "yyyyMMdd hh:mm") & "'"
+            mQuery = mQuery & "0,'','','" & SqlText(sUserId) & "','" & Format(Now, "yyyyMMdd HH:mm") & "'"
             mQuery = mQuery & ")"
 
             mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
@@ -106,7 +106,7 @@ Partial Public Class NorriNo
             mQuery = mQuery & "docname='" & SqlText(Trim(docname.Text)) & "',"
 
             mQuery = mQuery & "updtuser='" & SqlText(sUserId) & "',"
-            mQuery = mQuery & "updtdttm='" & Format(Now, "yyyyMMdd hh:mm") & "' "
+            mQuery = mQuery & "updtdttm='" & Format(Now, "yyyyMMdd HH:mm") & "' "
 
             mQuery = mQuery & "where brancode=" & Val(brancode.Text) & " and  vochtype='" & SqlText(vochtype.Text) & "' and vochno='" & SqlText(vochno.Text) & "' "
             mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
@@ -139,7 +139,7 @@ Partial Public Class NorriNo
 
         For c = 0 To DataGridView1.Rows.Count - 1
             ' Rows with no account code are skipped entirely, whatever their amounts.
-            If IsDBNull(DataGridView1.Rows(c).Cells("acctcode").Value) = True Then
+            If IsDBNull(DataGridView1.Rows(c).Cells("acctcode").Value) = True Or IsNothing(DataGridView1.Rows(c).Cells("acctcode").Value) Then
                 Continue For
             End If
 

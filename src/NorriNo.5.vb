@@ -69,13 +69,13 @@ Partial Public Class NorriNo
                     ' A blank cell is not an error. The message appears only when something was
                     ' typed and no account matched.
                     If dttable.Rows.Count <= 0 Then
-                        If Len(Trim(DataGridView1.CurrentRow.Cells("acctcode").Value)) > 0 Then
+                        If Len(Trim("" & DataGridView1.CurrentRow.Cells("acctcode").Value)) > 0 Then
                             mErrMessage = "Invalid Code, please enter a valid one!"
                             Beep()
                         End If
                     Else
                         If IsDBNull(dttable.Rows(0)("acctcode")) Then
-                            If Len(Trim(DataGridView1.CurrentRow.Cells("acctcode").Value)) > 0 Then
+                            If Len(Trim("" & DataGridView1.CurrentRow.Cells("acctcode").Value)) > 0 Then
                                 mErrMessage = "Invalid Code, please enter a valid one!"
                                 Beep()
                             End If
@@ -107,13 +107,13 @@ Partial Public Class NorriNo
                     mErrMessage = " "
 
                     If dttable.Rows.Count <= 0 Then
-                        If Len(Trim(DataGridView1.CurrentRow.Cells("acctcode").Value)) > 0 Then
+                        If Len(Trim("" & DataGridView1.CurrentRow.Cells("acctcode").Value)) > 0 Then
                             mErrMessage = "Invalid Code, please enter a valid one!"
                             Beep()
                         End If
                     Else
                         If IsDBNull(dttable.Rows(0)("acctcode")) Then
-                            If Len(Trim(DataGridView1.CurrentRow.Cells("acctcode").Value)) > 0 Then
+                            If Len(Trim("" & DataGridView1.CurrentRow.Cells("acctcode").Value)) > 0 Then
                                 mErrMessage = "Invalid Code, please enter a valid one!"
                                 Beep()
                             End If
@@ -139,13 +139,13 @@ Partial Public Class NorriNo
                     mErrMessage = " "
 
                     If dttable.Rows.Count <= 0 Then
-                        If Len(Trim(DataGridView1.CurrentRow.Cells("projcode").Value)) > 0 Then
+                        If Len(Trim("" & DataGridView1.CurrentRow.Cells("projcode").Value)) > 0 Then
                             mErrMessage = "Invalid Code, please enter a valid one!"
                             Beep()
                         End If
                     Else
                         If IsDBNull(dttable.Rows(0)("projcode")) Then
-                            If Len(Trim(DataGridView1.CurrentRow.Cells("projcode").Value)) > 0 Then
+                            If Len(Trim("" & DataGridView1.CurrentRow.Cells("projcode").Value)) > 0 Then
                                 mErrMessage = "Invalid Code, please enter a valid one!"
                                 Beep()
                             End If
@@ -169,13 +169,13 @@ Partial Public Class NorriNo
                     mErrMessage = " "
 
                     If dttable.Rows.Count <= 0 Then
-                        If Len(Trim(DataGridView1.CurrentRow.Cells("projcode").Value)) > 0 Then
+                        If Len(Trim("" & DataGridView1.CurrentRow.Cells("projcode").Value)) > 0 Then
                             mErrMessage = "Invalid Code, please enter a valid one!"
                             Beep()
                         End If
                     Else
                         If IsDBNull(dttable.Rows(0)("projcode")) Then
-                            If Len(Trim(DataGridView1.CurrentRow.Cells("projcode").Value)) > 0 Then
+                            If Len(Trim("" & DataGridView1.CurrentRow.Cells("projcode").Value)) > 0 Then
                                 mErrMessage = "Invalid Code, please enter a valid one!"
                                 Beep()
                             End If
@@ -188,9 +188,8 @@ Partial Public Class NorriNo
 
                 ElseIf UCase(DataGridView1.Columns(DataGridView1.CurrentCell.ColumnIndex).Name) = UCase("H_refno") Then
 
-                    ' CInt converts the acctcode cell into the lookup's integer argument, so that
-                    ' cell must hold a whole number before this runs.
-                    DataGridView1.CurrentRow.Cells("refno").Value = HelpShow("SALES_REFNO", Me.Name, "", "RefNo", CInt(DataGridView1.CurrentRow.Cells("acctcode").Value), "")
+                    ' The row's account code filters the invoices by customer, in this branch.
+                    DataGridView1.CurrentRow.Cells("refno").Value = HelpShow("SALES_REFNO", Me.Name, "" & DataGridView1.CurrentRow.Cells("acctcode").Value, "RefNo", CInt(Val(brancode.Text)), "")
 
                 ElseIf UCase(DataGridView1.Columns(DataGridView1.CurrentCell.ColumnIndex).Name) = UCase("H_refdate") Then
                     SelectPickDate = False
@@ -202,8 +201,9 @@ Partial Public Class NorriNo
 
                 ElseIf UCase(DataGridView1.Columns(DataGridView1.CurrentCell.ColumnIndex).Name) = UCase("H_remarks") Then
                     ' The remarks panel edits a copy of the cell. Button1 writes it back to
-                    ' whatever row is current at that moment.
-                    remarks.Text = DataGridView1.CurrentRow.Cells("remarks").Value
+                    ' the row it was opened on.
+                    mRemarksRow = DataGridView1.CurrentRow
+                    remarks.Text = "" & DataGridView1.CurrentRow.Cells("remarks").Value
                     ShowRemarks.Visible = True
                     remarks.Focus()
 
@@ -254,7 +254,7 @@ Partial Public Class NorriNo
         ShowRemarks.Visible = False
         ' The text is trimmed on the way back, so leading and trailing spaces never reach the
         ' grid.
-        DataGridView1.CurrentRow.Cells("REMARKS").Value = Trim(remarks.Text)
+        mRemarksRow.Cells("REMARKS").Value = Trim(remarks.Text)
         DataGridView1.Focus()
 
     End Sub

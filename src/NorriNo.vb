@@ -39,6 +39,7 @@ Partial Public Class NorriNo
     Dim mFindQuery, mFindCond, mErrMessage As String
     Dim mCurrDate As Date
     Dim mCorrCode As String
+    Dim mRemarksRow As DataGridViewRow
     ''' <summary>
     ''' Booleans start as False, so every permission is off until it is set.
     ''' </summary>
