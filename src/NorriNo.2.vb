@@ -357,17 +357,15 @@ Partial Public Class NorriNo
                 misErrors = VariantType.Empty
                 mErrMessage = ""
                 ' Cancellation is a flag update, not a row delete. The glmast header is stamped
-                ' with the user and a minute-precision time before the gltran lines are flagged.
-                ' An error from either update jumps to ErrorSave, shows the message and leaves the
-                ' form as it is.
+                ' with the user and a minute-precision time and the gltran lines are flagged, in
+                ' one exec_sql call, so both updates are made or neither. An error jumps to
+                ' ErrorSave, shows the message and leaves the form as it is.
                 mQuery = "Update glmast set "
                 mQuery = mQuery & "iscancel=1,"
                 mQuery = mQuery & "cancuser='" & MySqlHelper.EscapeString(sUserId) & "',"
                 mQuery = mQuery & "cancdttm='" & Format(Now, "yyyy-MM-dd HH:mm") & "' "
-                mQuery = mQuery & "Where brancode=" & Val(brancode.Text) & " and  vochtype='" & MySqlHelper.EscapeString(vochtype.Text) & "' and vochno='" & MySqlHelper.EscapeString(vochno.Text) & "' "
-                mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
-                If Len(Trim(mErrMessage)) > 0 Then GoTo ErrorSave
-                mQuery = "update gltran set iscancel=1 "
+                mQuery = mQuery & "Where brancode=" & Val(brancode.Text) & " and  vochtype='" & MySqlHelper.EscapeString(vochtype.Text) & "' and vochno='" & MySqlHelper.EscapeString(vochno.Text) & "'; "
+                mQuery = mQuery & "update gltran set iscancel=1 "
                 mQuery = mQuery & "Where brancode=" & Val(brancode.Text) & " and  vochtype='" & MySqlHelper.EscapeString(vochtype.Text) & "' and vochno='" & MySqlHelper.EscapeString(vochno.Text) & "' "
                 mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
                 If Len(Trim(mErrMessage)) > 0 Then GoTo ErrorSave
