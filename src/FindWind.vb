@@ -23,7 +23,7 @@ Public Class FindWind
 
 
         If Len(Trim(TextBox1.Text)) > 0 Then
-            sHelpCond2 = " and (" & sHelpColName & " like '%" & Replace(Trim(TextBox1.Text), "'", "''") & "%') "
+            sHelpCond2 = IIf(Len(Trim(sHelpCond1)) <> 0, " and (", " (") & sHelpColName & " like '%" & Replace(Trim(TextBox1.Text), "'", "''") & "%') "
         Else
             sHelpCond2 = ""
         End If
@@ -101,6 +101,8 @@ Public Class FindWind
                         TextBox2.Text = .Rows(e.RowIndex).Cells(1).Value
                     End If
                 End If
+                ' Echoing the pick into the search box must not search again and change TextBox2.
+                AutoRefresh.Checked = False
                 If IsDBNull(.Rows(e.RowIndex).Cells(1).Value) Then
                     TextBox1.Text = ""
                 Else

@@ -301,9 +301,9 @@ Module HelpModule
                 sHelpQuery = "select ctrlcode,ctrldesc from glcontrols" & sYearTag & " "
                 sHelpCond1 = "(iscancel is null or iscancel<=0) and (inactive is null or inactive<=0) "
                 sHelpCond2 = ""
-                sHelpOrder = "acctdesc"
+                sHelpOrder = "ctrldesc"
                 'Set SearchOrder & Select Order
-                sHelpColName = "acctdesc"
+                sHelpColName = "ctrldesc"
                 sHelpRSet = sHelpQuery & "where " & sHelpCond1 & " " & sHelpCond2 & " order by " & sHelpOrder
 
             Case "CLASSCODE"
@@ -674,6 +674,7 @@ Module HelpModule
         If sHelpExst Then
             With New FindWind()
                 .ShowDialog()
+                .Dispose()
             End With
         End If
 

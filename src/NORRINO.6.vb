@@ -115,7 +115,7 @@ Partial Public Class NorriNo
 
             ExportData.Append("<td align='right' valign='top' style='border: solid 1px blue;'>")
             ' A DBNull cell is written as a non-breaking space so the cell keeps its height and
-            ' border. Any other value is appended as its string form.
+            ' border. Any other value is appended as its string form, the text cells HTML-encoded.
             If IsDBNull(DataGridView1.Rows(i).Cells("tranno").Value) Then
                 ExportData.Append("&nbsp;")
             Else
@@ -127,7 +127,7 @@ Partial Public Class NorriNo
             If IsDBNull(DataGridView1.Rows(i).Cells("acctcode").Value) Then
                 ExportData.Append("&nbsp;")
             Else
-                ExportData.Append(DataGridView1.Rows(i).Cells("acctcode").Value)
+                ExportData.Append(System.Net.WebUtility.HtmlEncode(DataGridView1.Rows(i).Cells("acctcode").Value))
             End If
             ExportData.Append("</td>")
 
@@ -135,7 +135,7 @@ Partial Public Class NorriNo
             If IsDBNull(DataGridView1.Rows(i).Cells("acctdesc").Value) Then
                 ExportData.Append("&nbsp;")
             Else
-                ExportData.Append(DataGridView1.Rows(i).Cells("acctdesc").Value)
+                ExportData.Append(System.Net.WebUtility.HtmlEncode(DataGridView1.Rows(i).Cells("acctdesc").Value))
             End If
             ExportData.Append("</td>")
 
@@ -143,7 +143,7 @@ Partial Public Class NorriNo
             If IsDBNull(DataGridView1.Rows(i).Cells("refno").Value) Then
                 ExportData.Append("&nbsp;")
             Else
-                ExportData.Append(DataGridView1.Rows(i).Cells("refno").Value)
+                ExportData.Append(System.Net.WebUtility.HtmlEncode(DataGridView1.Rows(i).Cells("refno").Value))
             End If
             ExportData.Append("</td>")
 
@@ -151,7 +151,7 @@ Partial Public Class NorriNo
             If IsDBNull(DataGridView1.Rows(i).Cells("remarks").Value) Then
                 ExportData.Append("&nbsp;")
             Else
-                ExportData.Append(DataGridView1.Rows(i).Cells("remarks").Value)
+                ExportData.Append(System.Net.WebUtility.HtmlEncode(DataGridView1.Rows(i).Cells("remarks").Value))
             End If
             ExportData.Append("</td>")
 

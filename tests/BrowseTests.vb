@@ -81,7 +81,7 @@ Public Class BrowseTests
     Public Sub SwitchBranchListsTheBranchesAndReloadsUnderThePick()
         OnScreenWith(Sub()
                          AddVoucher(Month & "0001", Today, {"1001", 10D, 0D}, {"4001", 0D, 10D})
-                         Sql("insert into adbranches values(3,'Harbour Branch',0)")
+                         Sql("insert into adbranches values(3,'Harbour Branch',0),(4,'Harbour',0)")
                          Sql("insert into glmast(brancode,vochtype,vochno,vochdate) values(2,'JV',@p0,curdate())", Month & "0001")
                          Sql("insert into gltran(brancode,vochtype,vochno,tranno,acctcode,dramount,cramount) values(2,'JV',@p0,1,'2222',5,0)", Month & "0001")
                      End Sub, FormTag(linkdoc:=Month & "0001"),
@@ -94,10 +94,16 @@ Public Class BrowseTests
                                                    w.cmdOK.PerformClick()
                                                End Sub)
                          Press(f.cmdSwBranch)
-                         Assert.Equal({"Head Office", "City Branch", "Harbour Branch"}, listed)
+                         Assert.Equal({"Head Office", "City Branch", "Harbour Branch", "Harbour"}, listed)
                          Assert.Equal("2 - City Branch", f.cmdSwBranch.Text)
                          Assert.Equal("2", f.brancode.Text)
                          Assert.Equal("2222", Codes(f))
+                         WhenOpen(Of FindWind)(Sub(w)
+                                                   w.DataGridView1.CurrentCell = w.DataGridView1.Rows(3).Cells(0)
+                                                   Raise(w.DataGridView1, "OnCellDoubleClick", New DataGridViewCellEventArgs(0, 3))
+                                               End Sub)
+                         Press(f.cmdSwBranch)
+                         Assert.Equal("4 - Harbour", f.cmdSwBranch.Text)
                          Press(f.cmdNew)
                          Assert.False(f.cmdSwBranch.Enabled)
                      End Sub)
@@ -199,7 +205,10 @@ Public Class BrowseTests
 
     <Fact>
     Public Sub PrintShowsTheVoucherPage()
-        OnScreenWith(AddressOf ThreeVouchers, FormTag(linkdoc:=Month & "0003"),
+        OnScreenWith(Sub()
+                         ThreeVouchers()
+                         Sql("update gltran set remarks='Tea & coffee <office>' where vochno=@p0", Month & "0003")
+                     End Sub, FormTag(linkdoc:=Month & "0003"),
                      Sub(f)
                          Dim page As String = Nothing
                          WhenOpen(Of ShowHTMLRpt)(Sub(r)
@@ -209,7 +218,7 @@ Public Class BrowseTests
                                                   End Sub)
                          Press(f.cmdPrvw)
                          For Each part In {"<h1>Norrino Trading", "Journal Voucher", "JV - 1-" & Month & "0003", Format(Today, "dd-MMM-yyyy"),
-                                           ">1002<", ">Bank Account<", ">4001<", ">Sales<", "Total : </td><td align='right' valign='top' style='border: solid 1px blue;'>30.00</td>"}
+                                           ">1002<", ">Bank Account<", ">4001<", ">Sales<", ">Tea &amp; coffee &lt;office&gt;<", "Total : </td><td align='right' valign='top' style='border: solid 1px blue;'>30.00</td>"}
                              Assert.Contains(part, page)
                          Next
                      End Sub)
