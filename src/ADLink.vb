@@ -74,6 +74,7 @@ Module ADLink
             mstrPass = mstrPass + "<ACCESS>" + sAccess + "</ACCESS>"
             mstrPass = mstrPass + "<LINKDOC>" + sLinkDoc + "</LINKDOC>"
 
+            If sFormname.Trim.Length > 0 Then FrmExist = True
             If sDLLName.Trim.Length > 0 Then
                 If File.Exists(sStartupPath + "\components\" + sDLLName + ".dll") = False Then
                     DLLExist = False
@@ -171,6 +172,7 @@ Module ADLink
             mstrPass = mstrPass + "<ACCESS>" + sAccess + "</ACCESS>"
             mstrPass = mstrPass + "<LINKDOC>" + sLinkDoc + "</LINKDOC>"
 
+            If sFormname.Trim.Length > 0 Then FrmExist = True
             If sDLLName.Trim.Length > 0 Then
                 If File.Exists(sStartupPath + "\components\" + sDLLName + ".dll") = False Then
                     DLLExist = False

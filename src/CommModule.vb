@@ -92,11 +92,11 @@ Module CommModule
         If Not UCase(m_string).Contains(UCase(m_elementfm)) Then Return ("")
 
         Dim m_fm As Decimal = 0
-        m_fm = m_string.ToUpper.IndexOf(m_elementfm)
+        m_fm = m_string.ToUpper.IndexOf(UCase(m_elementfm))
         m_fm = m_fm + Len(m_elementfm) + 1
 
         Dim m_to As Decimal = 0
-        m_to = m_string.ToUpper.IndexOf(m_elementto)
+        m_to = m_string.ToUpper.IndexOf(UCase(m_elementto))
 
         Dim m_len As Decimal = 0
         m_len = m_to - m_fm + 1

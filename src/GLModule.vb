@@ -6,9 +6,9 @@ Module GLModule
     Public Function ChckGLVno(ByVal mvochdate As Object, ByVal mvochtype As Object, mbrancode As Object) As String
         Dim mSql As String = "select max(vochno) as MaxVochno "
         mSql &= "from glmast" & sYearTag & " "
-        mSql &= "where vochtype='" & Replace(Convert.ToString(mvochtype), "'", "''") & "' and brancode=" & mbrancode & " "
+        mSql &= "where vochtype='" & Replace(Convert.ToString(mvochtype), "'", "''") & "' and brancode=@brancode "
         mSql &= "and left(vochno,4)='" & Format(mvochdate, "yyMM") & "' "
-        Dim mRs As DataTable = getdata(dsnCompType, dsnCompStr, mSql)
+        Dim mRs As DataTable = getdata(dsnCompType, dsnCompStr, mSql, New MySql.Data.MySqlClient.MySqlParameter("@brancode", mbrancode))
         If mRs.Rows.Count > 0 Then
             If IsDBNull(mRs.Rows(0).Item("MaxVochno")) Then
                 Return Format(mvochdate, "yyMM") & "0001"
