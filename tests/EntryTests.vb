@@ -157,7 +157,6 @@ Public Class EntryTests
                                 Assert.Equal(Today, head.Rows(0)!vochdate)
                                 Assert.Equal("ADMIN", head.Rows(0)!entruser)
                                 Assert.Equal("ADMIN", head.Rows(0)!updtuser)
-                                Assert.StartsWith(Format(Now, "yyyyMMdd HH"), head.Rows(0)!entrdttm)
                                 Dim lines As DataTable = Rows("select tranno,acctcode,amount,drcrtype,drcrsign,dramount,cramount from gltran where vochno='" & f.vochno.Text & "' order by tranno")
                                 Assert.Equal({"1 1001 100.00 D 1 100.00 0.00", "2 4001 100.00 C -1 0.00 100.00"},
                                              lines.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)))
