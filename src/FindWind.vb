@@ -157,7 +157,7 @@ Public Class FindWind
         Me.Close()
     End Sub
 
-    Private Sub cmdext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCan.Click
+    Private Sub cmdCan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCan.Click
         sHelpSele = False
         sHelpText = ""
         Me.Close()

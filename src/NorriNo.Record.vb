@@ -48,7 +48,7 @@ Partial Public Class NorriNo
         End Select
 
     End Function
-    Private Sub GLChrtCtrl_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
+    Private Sub NorriNo_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
         Dim screenRectangle As Rectangle = Screen.FromControl(Me).WorkingArea
         ' This recenters the form on the working area of its current screen after every resize.
         ' For example, a 1920-wide area and an 800-wide form give Left = 960 - 400 = 560.
@@ -58,7 +58,7 @@ Partial Public Class NorriNo
         Me.Left = x
     End Sub
 
-    Private Sub POUpdtPUR_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub NorriNo_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim FV As String = ""
         Dim AN As String = Me.[GetType]().Assembly.GetName().Name
         AN = AN + ".dll"
