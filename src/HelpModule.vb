@@ -678,7 +678,6 @@ Module HelpModule
             End With
         End If
 
-        HelpShow = sHelpSele
         If sHelpSele Then
             HelpShow = sHelpText
         Else

@@ -196,8 +196,6 @@ Partial Public Class NorriNo
                         updtdttm.Text = IIf(IsDBNull(sData.Rows(0)!updtdttm) = True, "", sData.Rows(0)!updtdttm)
                         cancuser.Text = IIf(IsDBNull(sData.Rows(0)!cancuser) = True, "", sData.Rows(0)!cancuser)
                         cancdttm.Text = IIf(IsDBNull(sData.Rows(0)!cancdttm) = True, "", sData.Rows(0)!cancdttm)
-                        Dim vochdtstr As String
-                        vochdtstr = Format(sData.Rows(0)!vochdate, "yyyyMMdd")
                         vochdate.Value = sData.Rows(0)!vochdate
                         If IsDBNull(sData.Rows(0)!docname) Then Me.docname.Text = "" Else If Len(Trim(sData.Rows(0)!docname)) <= 0 Then Me.docname.Text = "" Else Me.docname.Text = Trim(sData.Rows(0)!docname)
                     End If
@@ -327,8 +325,7 @@ Partial Public Class NorriNo
         misErrors = VariantType.Empty
         Dim bResult As Boolean = ChckPerd(vochdate.Value)
         If bResult = False Then
-            Dim retval As VariantType
-            retval = MsgBox("Invalid Date", MsgBoxStyle.OkOnly, "WARNING")
+            MsgBox("Invalid Date", MsgBoxStyle.OkOnly, "WARNING")
             misErrors = misErrors + 1
         End If
         If misErrors > 0 Then Exit Sub
@@ -346,7 +343,7 @@ Partial Public Class NorriNo
                     ' A blank result means nothing has been posted yet, and the check is skipped.
                     If pResult > Trim(postedDt) Then
                     Else
-                        Dim retval As Object = MsgBox("Cannot delete transactions in Posted Period", MsgBoxStyle.OkOnly, "WARNING")
+                        MsgBox("Cannot delete transactions in Posted Period", MsgBoxStyle.OkOnly, "WARNING")
                         misErrors = misErrors + 1
                     End If
                 End If
@@ -373,10 +370,10 @@ ErrorSave:
                 If Len(Trim(mErrMessage)) > 0 Then
                     misErrors = misErrors + 1
                     txtMessage.Text = mErrMessage
-                    Dim retval As Object = MsgBox("Cancellation Failed ...... " & Trim(mErrMessage), MsgBoxStyle.OkOnly)
+                    MsgBox("Cancellation Failed ...... " & Trim(mErrMessage), MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
-                Dim retval2 As Object = MsgBox("Document Cancelled Seccessfully!", MsgBoxStyle.OkOnly)
+                MsgBox("Document Cancelled Seccessfully!", MsgBoxStyle.OkOnly)
                 ' After a successful cancel the voucher number is cleared and the form returns to
                 ' browse mode. InitReco then finds no record and shows an empty form.
                 vochno.Text = ""

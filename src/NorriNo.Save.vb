@@ -8,7 +8,6 @@ Partial Public Class NorriNo
 
     Private Sub cmdsav_Click(sender As System.Object, e As System.EventArgs) Handles cmdSav.Click
         Dim mChckPerd As Boolean
-        Dim mAnswer As VariantType
 
         ' misErrors starts clear, so a save refused earlier does not block this one.
         misErrors = VariantType.Empty
@@ -18,7 +17,7 @@ Partial Public Class NorriNo
 
         mChckPerd = ChckPerd(vochdate.Value)
         If mChckPerd = False Then
-            mAnswer = MsgBox("Invalid Date", MsgBoxStyle.OkOnly, "WARNING")
+            MsgBox("Invalid Date", MsgBoxStyle.OkOnly, "WARNING")
             misErrors = misErrors + 1
         End If
 
@@ -38,7 +37,7 @@ Partial Public Class NorriNo
                 ' Both sides compare as text, which orders correctly only because yyyyMMdd is
                 ' fixed width. A voucher dated on or before the last posting date is refused.
                 If mFmtdt <= Trim(mLastDt) Then
-                    mAnswer = MsgBox("Cannot delete transactions in Posted Period", MsgBoxStyle.OkOnly, "WARNING")
+                    MsgBox("Cannot delete transactions in Posted Period", MsgBoxStyle.OkOnly, "WARNING")
                     misErrors = misErrors + 1
                 End If
             End If
@@ -47,16 +46,16 @@ Partial Public Class NorriNo
 
         misErrors = Nothing
         If misErrors <= 0 And IsDBNull(Me.vochdate.Value) = True Then
-            mAnswer = MsgBox("Date not properly entered!", MsgBoxStyle.OkOnly, "WARNING")
+            MsgBox("Date not properly entered!", MsgBoxStyle.OkOnly, "WARNING")
             misErrors = misErrors + 1
         End If
         If misErrors <= 0 And Val(DiffAmnt.Text) <> 0 Then
-            mAnswer = MsgBox("Difference must be NIL in order to save the voucher", MsgBoxStyle.OkOnly, "WARNING")
+            MsgBox("Difference must be NIL in order to save the voucher", MsgBoxStyle.OkOnly, "WARNING")
             misErrors = misErrors + 1
         End If
 
         If misErrors <= 0 And (DataGridView1.Rows.Count <= 0 OrElse DataGridView1.Rows(0).IsNewRow) Then
-            mAnswer = MsgBox("No Child Transactions exist, save will not process further", MsgBoxStyle.OkOnly, "WARNING")
+            MsgBox("No Child Transactions exist, save will not process further", MsgBoxStyle.OkOnly, "WARNING")
             misErrors = misErrors + 1
         End If
 
@@ -118,7 +117,6 @@ Partial Public Class NorriNo
 
         End If
 
-        Dim mIsCancel As String = "" & Chr(34) & ""
         ' Existing lines are only flagged iscancel=1 here, not deleted, so the voucher keeps its
         ' old lines until the new ones are written; the delete of flagged lines runs last.
         mQuery = "update gltran set iscancel=1 "
