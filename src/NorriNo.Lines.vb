@@ -350,7 +350,7 @@ Partial Public Class NorriNo
         ' registered for it. Mono's shell start of a web address never reaches xdg-open, so there
         ' xdg-open is called by name.
         If Environment.OSVersion.Platform = PlatformID.Unix Then
-            System.Diagnostics.Process.Start("xdg-open", Chr(34) & tmpFileFullPath & Chr(34))
+            System.Diagnostics.Process.Start("xdg-open", ControlChars.Quote & tmpFileFullPath & ControlChars.Quote)
         Else
             System.Diagnostics.Process.Start(tmpFileFullPath)
         End If

@@ -9,14 +9,14 @@ Partial Public Class NorriNo
 
     Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As System.Windows.Forms.Keys) As Boolean
 
-        ' WParam carries the virtual key code without modifiers, so 13 is Enter with or without
-        ' Shift. Enter moves focus like Tab on the listed control types, and all other keys go to
-        ' the base handler.
+        ' WParam carries the virtual key code without modifiers, so Keys.Enter matches Enter with or
+        ' without Shift. Enter moves focus like Tab on the listed control types, and all other keys
+        ' go to the base handler.
         Dim ThisKeyCode As Keys = msg.WParam.ToInt32()
         Dim ActivControl As String
         Select Case ThisKeyCode
-            Case 13
-                ActivControl = ActiveControl.GetType().Name.Trim().ToString().ToUpper()
+            Case Keys.Enter
+                ActivControl = ActiveControl.GetType().Name.ToUpper()
                 Select Case ActivControl
                     Case "NumericUpDown".ToUpper()
                         SendKeys.Send("{tab}")
@@ -74,10 +74,10 @@ Partial Public Class NorriNo
         ' Each position of sAccess grants one right: 1 add, 2 edit, 3 delete, 4 print. For
         ' example, "1101" allows everything but delete. A string shorter than four characters
         ' leaves the missing rights false.
-        AlowAdd = CBool(IIf(Mid$(sAccess, 1, 1) = "1", True, False))
-        AlowEdt = CBool(IIf(Mid$(sAccess, 2, 1) = "1", True, False))
-        AlowDel = CBool(IIf(Mid$(sAccess, 3, 1) = "1", True, False))
-        AlowPrnt = CBool(IIf(Mid$(sAccess, 4, 1) = "1", True, False))
+        AlowAdd = (Mid$(sAccess, 1, 1) = "1")
+        AlowEdt = (Mid$(sAccess, 2, 1) = "1")
+        AlowDel = (Mid$(sAccess, 3, 1) = "1")
+        AlowPrnt = (Mid$(sAccess, 4, 1) = "1")
         '** set to non-initialize mode
         ActiInit = VariantType.Empty
         CurRec = VariantType.Empty

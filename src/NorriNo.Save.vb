@@ -96,7 +96,7 @@ Partial Public Class NorriNo
         If Len(Trim(mErrMessage)) <= 0 Then
             mQuery = "Update glmast Set "
 
-            mQuery = mQuery & "vochdate='" & Format(CDate(Me.vochdate.Value), "yyyy-MM-dd").ToString & "',"
+            mQuery = mQuery & "vochdate='" & Format(Me.vochdate.Value, "yyyy-MM-dd") & "',"
             mQuery = mQuery & "corrcode='',"
             mQuery = mQuery & "cheqno='',"
             mQuery = mQuery & "cheqdate='',"
@@ -173,7 +173,7 @@ Partial Public Class NorriNo
 
                 ' All line inserts are joined with ";" and sent in one exec_sql call.
                 mUpdates = mUpdates & "Values(" & Val(brancode.Text) & ",'" & SqlText(vochtype.Text) & "','" & SqlText(vochno.Text) & "'," & mtranno & ","
-                mUpdates = mUpdates & "'" & Format(CDate(vochdate.Value), "yyyy-MM-dd").ToString & "',"
+                mUpdates = mUpdates & "'" & Format(vochdate.Value, "yyyy-MM-dd") & "',"
 
                 If IsDBNull(DataGridView1.Rows(c).Cells("acctcode").Value) = True Then
                     mUpdates = mUpdates & "'',"
