@@ -42,21 +42,21 @@ Module ADLink
 
         End If
 
-        Dim c As DataTable = getdata(dsnCompType, dsnCompStr, mQuery)
+        Dim dtMenu As DataTable = getdata(dsnCompType, dsnCompStr, mQuery)
 
-        If c.Rows.Count >= 1 Then
+        If dtMenu.Rows.Count >= 1 Then
             sAccess = ""
-            sMenuid = IIf(IsDBNull(c.Rows(0).Item("menuid")) = True, "", c.Rows(0).Item("menuid"))
-            sMenudesc = IIf(IsDBNull(c.Rows(0).Item("menudesc")) = True, "", c.Rows(0).Item("menudesc"))
-            sFormname = IIf(IsDBNull(c.Rows(0).Item("formname")) = True, "", c.Rows(0).Item("formname"))
-            sFormpara = IIf(IsDBNull(c.Rows(0).Item("formpara")) = True, "", c.Rows(0).Item("formpara"))
-            sModuleId = IIf(IsDBNull(c.Rows(0).Item("moduleid")) = True, "", c.Rows(0).Item("moduleid"))
-            sDLLName = IIf(IsDBNull(c.Rows(0).Item("DLLName")) = True, "", c.Rows(0).Item("DLLName"))
-            sAccess = sAccess & IIf(Val(c.Rows(0).Item("AlowAdd").ToString) >= 1, "1", "0")
-            sAccess = sAccess & IIf(Val(c.Rows(0).Item("AlowEdt").ToString) >= 1, "1", "0")
-            sAccess = sAccess & IIf(Val(c.Rows(0).Item("AlowDel").ToString) >= 1, "1", "0")
-            sAccess = sAccess & IIf(Val(c.Rows(0).Item("AlowPrnt").ToString) >= 1, "1", "0")
-            sAccess = sAccess & IIf(Val(c.Rows(0).Item("AlowView").ToString) >= 1, "1", "0")
+            sMenuid = IIf(IsDBNull(dtMenu.Rows(0).Item("menuid")) = True, "", dtMenu.Rows(0).Item("menuid"))
+            sMenudesc = IIf(IsDBNull(dtMenu.Rows(0).Item("menudesc")) = True, "", dtMenu.Rows(0).Item("menudesc"))
+            sFormname = IIf(IsDBNull(dtMenu.Rows(0).Item("formname")) = True, "", dtMenu.Rows(0).Item("formname"))
+            sFormpara = IIf(IsDBNull(dtMenu.Rows(0).Item("formpara")) = True, "", dtMenu.Rows(0).Item("formpara"))
+            sModuleId = IIf(IsDBNull(dtMenu.Rows(0).Item("moduleid")) = True, "", dtMenu.Rows(0).Item("moduleid"))
+            sDLLName = IIf(IsDBNull(dtMenu.Rows(0).Item("DLLName")) = True, "", dtMenu.Rows(0).Item("DLLName"))
+            sAccess = sAccess & IIf(Val(dtMenu.Rows(0).Item("AlowAdd").ToString) >= 1, "1", "0")
+            sAccess = sAccess & IIf(Val(dtMenu.Rows(0).Item("AlowEdt").ToString) >= 1, "1", "0")
+            sAccess = sAccess & IIf(Val(dtMenu.Rows(0).Item("AlowDel").ToString) >= 1, "1", "0")
+            sAccess = sAccess & IIf(Val(dtMenu.Rows(0).Item("AlowPrnt").ToString) >= 1, "1", "0")
+            sAccess = sAccess & IIf(Val(dtMenu.Rows(0).Item("AlowView").ToString) >= 1, "1", "0")
 
             Dim oDLL As Object
             oDLL = New Object
@@ -140,21 +140,21 @@ Module ADLink
 
         End If
 
-        Dim c As DataTable = getdata(dsnCompType, dsnCompStr, mQuery)
+        Dim dtMenu As DataTable = getdata(dsnCompType, dsnCompStr, mQuery)
 
-        If c.Rows.Count >= 1 Then
+        If dtMenu.Rows.Count >= 1 Then
             sAccess = ""
-            sMenuid = IIf(IsDBNull(c.Rows(0).Item("menuid")) = True, "", c.Rows(0).Item("menuid"))
-            sMenudesc = IIf(IsDBNull(c.Rows(0).Item("menudesc")) = True, "", c.Rows(0).Item("menudesc"))
-            sFormname = IIf(IsDBNull(c.Rows(0).Item("formname")) = True, "", c.Rows(0).Item("formname"))
-            sFormpara = IIf(IsDBNull(c.Rows(0).Item("formpara")) = True, "", c.Rows(0).Item("formpara"))
-            sModuleId = IIf(IsDBNull(c.Rows(0).Item("moduleid")) = True, "", c.Rows(0).Item("moduleid"))
-            sDLLName = IIf(IsDBNull(c.Rows(0).Item("DLLName")) = True, "", c.Rows(0).Item("DLLName"))
-            sAccess = sAccess & IIf(Val(c.Rows(0).Item("AlowAdd").ToString) >= 1, "1", "0")
-            sAccess = sAccess & IIf(Val(c.Rows(0).Item("AlowEdt").ToString) >= 1, "1", "0")
-            sAccess = sAccess & IIf(Val(c.Rows(0).Item("AlowDel").ToString) >= 1, "1", "0")
-            sAccess = sAccess & IIf(Val(c.Rows(0).Item("AlowPrnt").ToString) >= 1, "1", "0")
-            sAccess = sAccess & IIf(Val(c.Rows(0).Item("AlowView").ToString) >= 1, "1", "0")
+            sMenuid = IIf(IsDBNull(dtMenu.Rows(0).Item("menuid")) = True, "", dtMenu.Rows(0).Item("menuid"))
+            sMenudesc = IIf(IsDBNull(dtMenu.Rows(0).Item("menudesc")) = True, "", dtMenu.Rows(0).Item("menudesc"))
+            sFormname = IIf(IsDBNull(dtMenu.Rows(0).Item("formname")) = True, "", dtMenu.Rows(0).Item("formname"))
+            sFormpara = IIf(IsDBNull(dtMenu.Rows(0).Item("formpara")) = True, "", dtMenu.Rows(0).Item("formpara"))
+            sModuleId = IIf(IsDBNull(dtMenu.Rows(0).Item("moduleid")) = True, "", dtMenu.Rows(0).Item("moduleid"))
+            sDLLName = IIf(IsDBNull(dtMenu.Rows(0).Item("DLLName")) = True, "", dtMenu.Rows(0).Item("DLLName"))
+            sAccess = sAccess & IIf(Val(dtMenu.Rows(0).Item("AlowAdd").ToString) >= 1, "1", "0")
+            sAccess = sAccess & IIf(Val(dtMenu.Rows(0).Item("AlowEdt").ToString) >= 1, "1", "0")
+            sAccess = sAccess & IIf(Val(dtMenu.Rows(0).Item("AlowDel").ToString) >= 1, "1", "0")
+            sAccess = sAccess & IIf(Val(dtMenu.Rows(0).Item("AlowPrnt").ToString) >= 1, "1", "0")
+            sAccess = sAccess & IIf(Val(dtMenu.Rows(0).Item("AlowView").ToString) >= 1, "1", "0")
 
             Dim oDLL As Object
             oDLL = New Object
