@@ -5,7 +5,7 @@ Module CommModule
     Dim mQuery As String
 
     Public Function calcDiv(ByVal f_numeric1 As Double, ByVal f_numeric2 As Double) As Double
-        If (f_numeric1 = 0 = False) And (f_numeric2 = 0 = False) Then
+        If f_numeric1 <> 0 And f_numeric2 <> 0 Then
             Return ((f_numeric1 / f_numeric2))
         Else
             Return (0)

@@ -8,8 +8,6 @@ Partial Public Class NorriNo
     ''' nothing to disk; the caller decides what to do with the markup.
     ''' </summary>
     Private Function ConvertToHtmlFile() As String
-        Dim strHTMLText As String = ""
-
         Dim ExportData As New System.Text.StringBuilder
 
         ExportData.Append("<html xmlns='http://www.w3.org/1999/xhtml'>")
@@ -237,9 +235,7 @@ Partial Public Class NorriNo
 
         ' The result is the concatenation of every Append above, in call order. Moving a block
         ' moves it on the page.
-        strHTMLText = ExportData.ToString()
-
-        Return strHTMLText
+        Return ExportData.ToString()
     End Function
 #End Region
 

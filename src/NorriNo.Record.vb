@@ -4,9 +4,6 @@ Imports MySql.Data.MySqlClient
 Partial Public Class NorriNo
     Inherits System.Windows.Forms.Form
 
-    '** Form Specific variables
-    '** Form specific variables
-
     Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As System.Windows.Forms.Keys) As Boolean
 
         ' WParam carries the virtual key code without modifiers, so Keys.Enter matches Enter with or
