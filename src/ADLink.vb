@@ -59,7 +59,6 @@ Module ADLink
             sAccess = sAccess & IIf(Val(dtMenu.Rows(0).Item("AlowView").ToString) >= 1, "1", "0")
 
             Dim oDLL As Object
-            oDLL = New Object
 
             mstrPass = ""
             mstrPass = mstrPass + "<CTYPE>" + dsnCompType + "</CTYPE>"
@@ -157,7 +156,6 @@ Module ADLink
             sAccess = sAccess & IIf(Val(dtMenu.Rows(0).Item("AlowView").ToString) >= 1, "1", "0")
 
             Dim oDLL As Object
-            oDLL = New Object
 
             mstrPass = ""
             mstrPass = mstrPass + "<CTYPE>" + dsnCompType + "</CTYPE>"

@@ -32,7 +32,6 @@ Public Class FindWind
             sHelpRSet = sHelpRSet & " where " & sHelpCond1 & " " & sHelpCond2
         End If
         sHelpRSet = sHelpRSet & " " & sHelpQuery2 & " order by " & sHelpOrder
-        dtFindHelpData = New DataTable("HelpData")
         dtFindHelpData = getdata(dsnCompType, dsnCompStr, sHelpRSet)
         DataGridView1.DataSource = dtFindHelpData.DefaultView
         SetupGridView()
